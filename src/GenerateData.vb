@@ -13,12 +13,13 @@ Public Class DataHandle
         For Each element In convert
             Dim nameLabel As String = element.Replace(vbLf, "").Replace(":", "").TrimStart("-")
             ' Any line containing ER_ or A_ plus a digit opens a new block keyed by its cleaned
-            ' text. A repeated key makes Dictionary.Add throw.
+            ' text. A repeated key makes Dictionary.Add throw. Lines before the first block are
+            ' skipped.
             If Regex.IsMatch(nameLabel, "ER_\d|A_\d") Then
                 valueList = New List(Of String)
                 dictString.Add(nameLabel, valueList)
                 key = nameLabel
-            Else
+            ElseIf key IsNot Nothing Then
                 valueList.Add(nameLabel)
                 dictString(key) = valueList
             End If

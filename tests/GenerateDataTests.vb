@@ -12,6 +12,13 @@ Public Class DataHandleTests
     Public Sub ValueOfKeyGivesTheLinesOfThatBlock()
         Assert.Equal({"A_Speed <= A_Max", "A_Max > A_Min"}, data.getValueOfKey("ER_2"))
     End Sub
+
+    <Fact>
+    Public Sub LinesBeforeTheFirstBlockAreSkipped()
+        Dim titled As New DataHandle(vbCrLf & "Steps" & vbCrLf & "-A_1:" & vbCrLf & "A_Speed = A_Target")
+        Assert.Equal({"A_1"}, titled.getListKey())
+        Assert.Equal({"A_Speed = A_Target"}, titled.getValueOfKey("A_1"))
+    End Sub
 End Class
 
 Public Class SetParameterTests
