@@ -52,8 +52,8 @@ Public Class SetParameter
         Return "Can not find"
     End Function
     Public Function getLabelSet() As String
-        ' Alternatives are tried left to right, so "<" wins over "<=". Split then uses only the
-        ' first character of the match.
+        ' Alternatives are tried left to right, so "<" wins over "<=". Split then cuts at the whole
+        ' match, so "!=" leaves no "=" in the formula.
         Dim operation As String = "<|<=|>|>=|!=|==|="
         If Regex.IsMatch(sValue, operation) Then
             Dim strArray As String() = sValue.Split(getStringRegex(operation))
