@@ -126,7 +126,6 @@ Public Class CheckFunctionFormula
         sValue = value
     End Sub
     Public Function getListLabel() As List(Of String)
-        Dim ex = New SetParameter(sValue)
         Dim listLabel As New List(Of String)
         Dim label As String = "((_[a-zA-Z*]+))+|[a-zA-Z]+((_[a-zA-Z*]+))+"
         Dim mc As MatchCollection
@@ -151,7 +150,6 @@ Public Class CheckFunctionFormula
         Return "[" & result.Substring(0, result.Length - 2) & "]"
     End Function
     Public Function generateTuple(ByVal number As Double, ByVal operation As String) As String
-        Dim ex = New SetParameter(sValue)
         ' Here the whole input is the formula, with no label split off.
         Dim tuple As String = "(" & number & ", '" & operation & "', '" & sValue.Replace("Aufloesung_Drehzahl", "0.02") & "', [], " & convertListLabelToString() & ")"
         Return tuple
