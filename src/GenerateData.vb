@@ -44,10 +44,10 @@ Public Class SetParameter
         sValue = value
     End Sub
     Public Function getStringRegex(strRegex As String) As String
-        Dim copy = New Regex(strRegex)
-        Dim check = copy.Match(sValue)
-        If (check.Success) Then
-            Return check.Value
+        Dim expression = New Regex(strRegex)
+        Dim match = expression.Match(sValue)
+        If (match.Success) Then
+            Return match.Value
         End If
         Return "Can not find"
     End Function
@@ -84,20 +84,20 @@ Public Class setFunctionFormula
         sValue = value
     End Sub
     Public Function generateTuple(ByVal number As Double, ByVal operation As String) As String
-        Dim ex = New SetParameter(sValue)
+        Dim parameter = New SetParameter(sValue)
         ' Gives (number, 'operation', 'label', 'formula', [], [names]). The number is converted
         ' with the current culture.
-        Dim tuple As String = "(" & number & ", '" & operation & "', '" & ex.getLabelSet & "', '" & ex.getFormula.Replace("Aufloesung_Drehzahl", "0.02") & "', [], " & convertListLabelToString() & ")"
+        Dim tuple As String = "(" & number & ", '" & operation & "', '" & parameter.getLabelSet & "', '" & parameter.getFormula.Replace("Aufloesung_Drehzahl", "0.02") & "', [], " & convertListLabelToString() & ")"
         Return tuple
 
     End Function
     Public Function getListLabelOfFormula() As List(Of String)
-        Dim ex = New SetParameter(sValue)
+        Dim parameter = New SetParameter(sValue)
         Dim listLabel As New List(Of String)
         Dim label As String = "(([a-zA-Z]+)_)+[a-zA-Z\*]+"
         Dim mc As MatchCollection
-        If Regex.IsMatch(ex.getFormula, label) Then
-            mc = Regex.Matches(ex.getFormula, label)
+        If Regex.IsMatch(parameter.getFormula, label) Then
+            mc = Regex.Matches(parameter.getFormula, label)
 
         End If
         ' A formula with no matching name leaves mc as Nothing, and ArrayList's constructor then
